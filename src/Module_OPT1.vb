@@ -23,7 +23,7 @@ Module Module_OPT1
     ''' This is the counterparty code of the placeholder used when a document has no known buyer.
     ''' NIPs are compared with it, and it is used as Knt_Kod.
     ''' </summary>
-    Public _Nip_Nieokreslony As String = ""
+    Public _Nip_Nieokreslony As String = "!NIEOKREŚLONY!"
 
     ''' <summary>
     ''' These hold the rows waiting to be written. tbl_FakturyPlatnosci is matched to documents by
@@ -992,7 +992,7 @@ Module Module_OPT1
         Dim Licznik As Integer = 0
 
 
-        If tbl_FakturyVAT7.Count > 0 Then
+        If tbl_Faktury.Count > 0 Then
 
             JK_Bibliotekax_4.Form_Status_Dodaj_Opis("Liczba dokumentów do przeniesienia: " & liczba_faktur, False, "", False, False)
             If demo = True Then JK_Bibliotekax_4.Form_Status_Dodaj_Opis("#CWersja DEMO przenosi max 10 dokumentów.", False, "", False, False)

@@ -83,10 +83,11 @@ Module Module1
                     Try
                         Dim _lista_faktur As New ArrayList
                         Dim _t2 As String = _ZawartoscPliku
-                        ' Sales rows are taken only from text before the SprzedazCtrl tag. If that
+                        ' Sales rows are taken only from text before the SprzedazCtrl tag, without
+                        ' its "<", which a file without a prefix would read as one more tag. If that
                         ' tag is missing, Mid gets length 0, the text is empty and no sales rows
                         ' are read.
-                        _t2 = Mid(_t2, 1, InStr(_t2, "<" & _Przedr & "SprzedazCtrl>"))
+                        _t2 = Mid(_t2, 1, Math.Max(InStr(_t2, "<" & _Przedr & "SprzedazCtrl>") - 1, 0))
                         _lista_faktur.AddRange(JK_Split(_t2, "<" & _Przedr & "SprzedazWiersz", StringSplitOptions.RemoveEmptyEntries))
                         ' This drops the piece that comes before the first row tag.
                         If _lista_faktur.Count > 0 Then _lista_faktur.RemoveAt(0)
@@ -94,7 +95,7 @@ Module Module1
                         _t2 = _ZawartoscPliku
                         ' This cut also holds the whole sales section, but that text lies before
                         ' the first purchase row tag.
-                        _t2 = Mid(_t2, 1, InStr(_t2, "<" & _Przedr & "ZakupCtrl>"))
+                        _t2 = Mid(_t2, 1, Math.Max(InStr(_t2, "<" & _Przedr & "ZakupCtrl>") - 1, 0))
                         Dim _lista_faktur_B As New ArrayList
                         _lista_faktur_B.AddRange(JK_Split(_t2, "<" & _Przedr & "ZakupWiersz", StringSplitOptions.RemoveEmptyEntries))
                         If _lista_faktur_B.Count > 0 Then _lista_faktur_B.RemoveAt(0)

@@ -14,6 +14,8 @@ Friend Module Pomocnik
     Private Watek_Okien As Form
     Friend ReadOnly Folder_Firm As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Firmy")
     Friend Firma As String
+    ''' <summary>The titles and texts of the modal boxes that the test's code opened, and that the test closed.</summary>
+    Friend Komunikaty As String
 
     ''' <summary>The program's main window, as the modules reach it (the default instance of this thread).</summary>
     Friend ReadOnly Property Okno As Form1
@@ -22,7 +24,10 @@ Friend Module Pomocnik
         End Get
     End Property
 
-    ''' <summary>Runs the test on the Windows Forms thread with a fresh copy of the company DEMO chosen in Form1 and the modules' rows emptied.</summary>
+    ''' <summary>
+    ''' Runs the test on the Windows Forms thread with a fresh copy of the company DEMO chosen in
+    ''' Form1 and the modules' rows emptied; a Windows Forms timer closes each modal box it opens.
+    ''' </summary>
     Friend Sub Test(ByVal Cialo As Action)
         If Watek_Okien Is Nothing Then
             Dim gotowe As New ManualResetEvent(False)
@@ -49,7 +54,17 @@ Friend Module Pomocnik
                                    tbl_FakturyVAT7.Clear()
                                    tbl_FakturyPlatnosci.Clear()
                                    pDokumenty_VAT.Dokumenty_VAT = {}
-                                   Cialo()
+                                   Komunikaty = ""
+                                   Using zegar As New System.Windows.Forms.Timer With {.Interval = 200}
+                                       AddHandler zegar.Tick, Sub()
+                                                                  For Each pudelko In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal).ToList
+                                                                      Komunikaty &= pudelko.Text & ": " & String.Join(" ", pudelko.Controls.Cast(Of Control).Select(Function(c) c.Text)) & ControlChars.NewLine
+                                                                      pudelko.Close()
+                                                                  Next
+                                                              End Sub
+                                       zegar.Start()
+                                       Cialo()
+                                   End Using
                                Catch ex As Exception
                                    blad = ex
                                End Try
@@ -96,22 +111,6 @@ Friend Module Pomocnik
     ''' <summary>The counterparty of the entry, as the company's table holds it.</summary>
     Friend Function Kontrahent(ByVal Zapis As XElement) As XElement
         Return Rekordy("Kontrahenci").Single(Function(k) k.<Knt_KntID>.Value = Zapis.<VaN_KntID>.Value)
-    End Function
-
-    ''' <summary>Runs the body, closing every modal box it opens from a Windows Forms timer; gives the boxes' titles and texts.</summary>
-    Friend Function Zamykajac_Okna(ByVal Cialo As Action) As String
-        Dim teksty = ""
-        Using zegar As New System.Windows.Forms.Timer With {.Interval = 200}
-            AddHandler zegar.Tick, Sub()
-                                       For Each pudelko In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal).ToList
-                                           teksty &= pudelko.Text & ": " & String.Join(" ", pudelko.Controls.Cast(Of Control).Select(Function(c) c.Text)) & ControlChars.NewLine
-                                           pudelko.Close()
-                                       Next
-                                   End Sub
-            zegar.Start()
-            Cialo()
-        End Using
-        Return teksty
     End Function
 
     ''' <summary>Runs the body and gives the log it writes (the status window's lines also go to standard output).</summary>

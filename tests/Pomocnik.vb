@@ -1,7 +1,3 @@
-Imports System.Runtime.ExceptionServices
-Imports System.Text.RegularExpressions
-Imports System.Threading
-
 ' The tests share one Windows Forms thread and one default Form1, so they run one at a time.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 

@@ -1,7 +1,6 @@
 ' Stand-in for the ERP's CDNBase COM library, which cannot be had here (there is no COM): it logs
 ' in to a company database, kept as one XML file per company in the Firmy folder beside the
 ' program, and gives sessions whose Save writes their new and changed records back to that file.
-Imports System.IO
 
 Namespace CDNBase
 

@@ -15,8 +15,9 @@ Module Module1
         Dim _t As String = _NIP.ToUpper
         ' Blank input is returned upper-cased but not trimmed.
         If _t.Trim = "" Then Return _t
+        ' An empty fragment, as a list ending with "^" gives, removes nothing.
         For Each _Mask As String In _Czyszczenie_NIPu
-            _t = _t.Replace(_Mask.ToUpper, "").Trim
+            If _Mask <> "" Then _t = _t.Replace(_Mask.ToUpper, "").Trim
         Next
         Return _t
     End Function
@@ -287,6 +288,7 @@ Module Module1
                     '-------------------------------------------------------------------
                     If _Blad = True Then
                         Call JK_Bibliotekax_4.module_jk_progres.JK_Progres_Ukryj(JK_Progres)
+                        objReader.Close()
                         Exit Function
                     End If
                     _Form.Button_Zapisz.Text = "Rozpocznij import, liczba faktur: " & liczba_faktur

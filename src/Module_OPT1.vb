@@ -336,7 +336,8 @@ Module Module_OPT1
 
                     Try
                         ' A net amount that cannot be parsed throws, and the exception is caught
-                        ' below. The document still goes on to the duplicate check and save.
+                        ' and logged below. The document still goes on to the duplicate check and
+                        ' save.
                         If pom_tab_TraNag_row(7).ToString.Replace(".", ",") <> 0 Then
 
                             TraElem = Vat.Elementy.AddNew
@@ -365,6 +366,7 @@ Module Module_OPT1
                         End If
                     Catch ex As Exception
                         oo()
+                        JK_Bibliotekax_4.Form_Status_Dodaj_Opis("#CBłąd kwoty VAT, nie dodam jej do zapisu! " & ex.Message, False, "", False, False)
                     End Try
 
                     ' The second net/VAT pair (cells 9 and 10) is read only when the row has 10 or
@@ -401,6 +403,7 @@ Module Module_OPT1
                             End If
                         Catch ex As Exception
                             oo()
+                            JK_Bibliotekax_4.Form_Status_Dodaj_Opis("#CBłąd kwoty VAT, nie dodam jej do zapisu! " & ex.Message, False, "", False, False)
                         End Try
                         '----------------------------------------------------------------------
                     End If
@@ -439,6 +442,7 @@ Module Module_OPT1
                             End If
                         Catch ex As Exception
                             oo()
+                            JK_Bibliotekax_4.Form_Status_Dodaj_Opis("#CBłąd kwoty VAT, nie dodam jej do zapisu! " & ex.Message, False, "", False, False)
                         End Try
                         '----------------------------------------------------------------------
                     End If
@@ -656,14 +660,15 @@ Module Module_OPT1
                                 Vat.KategoriaOpis = TraElem.KatOpis
 
                             End If
-                            ' Together with the For loop's own step, this advances by two cells
-                            ' per pass, so each pass reads one net cell and the VAT cell after it.
-                            ' Pairs start at (10, 11), then (12, 13), and so on.
-                            x_kolumny = x_kolumny + 1
                             oo()
                         Catch ex As Exception
                             oo()
+                            JK_Bibliotekax_4.Form_Status_Dodaj_Opis("#CBłąd kwoty VAT, nie dodam jej do zapisu! " & ex.Message, False, "", False, False)
                         End Try
+                        ' Together with the For loop's own step, this advances by two cells per
+                        ' pass, also past a pair that failed, so each pass reads one net cell and
+                        ' the VAT cell after it. Pairs start at (10, 11), then (12, 13), and so on.
+                        x_kolumny = x_kolumny + 1
                     Next
                     oo()
                     'Atrybuty FP (jpk_v7) poze od wersji v7 do 19 pozycji (9 przyporządkowań)
@@ -1080,6 +1085,7 @@ Module Module_OPT1
 
                         End If
                     Catch ex As Exception
+                        JK_Bibliotekax_4.Form_Status_Dodaj_Opis("#CBłąd kwoty VAT, nie dodam jej do zapisu! " & ex.Message, False, "", False, False)
                     End Try
 
                     If pom_tab_TraNag_row.Count > 9 And pom_tab_TraNag_row.Count <= 11 Then
@@ -1110,7 +1116,7 @@ Module Module_OPT1
                                 End If
                             End If
                         Catch ex As Exception
-
+                            JK_Bibliotekax_4.Form_Status_Dodaj_Opis("#CBłąd kwoty VAT, nie dodam jej do zapisu! " & ex.Message, False, "", False, False)
                         End Try
 
                     End If
@@ -1144,7 +1150,7 @@ Module Module_OPT1
                                 End If
                             End If
                         Catch ex As Exception
-
+                            JK_Bibliotekax_4.Form_Status_Dodaj_Opis("#CBłąd kwoty VAT, nie dodam jej do zapisu! " & ex.Message, False, "", False, False)
                         End Try
 
                     End If

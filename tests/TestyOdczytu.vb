@@ -23,6 +23,19 @@ Public Class TestyOdczytu
                  Assert.Equal({"2024-01-31", "2024-01-30"}, {wiersz(6), wiersz(7)})
                  Assert.Equal(New ArrayList From {New Object() {3, "FP"}, New Object() {0, "GTU_01"}, New Object() {1, "MPP"}}, wiersz(8))
                  Assert.Equal({"K_20", "K_19", "K_45"}, wiersz.GetRange(10, wiersz.Count - 10).Cast(Of String()).Select(Function(k) k(1)))
+                 ' A list of texts to remove that ends with its separator.
+                 Dim ustawienia = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Ustawienia.txt")
+                 Dim tresc = File.ReadAllText(ustawienia)
+                 File.WriteAllText(ustawienia, tresc.Replace("=Brak^BR AK^B RAK", "=Brak^"))
+                 _Czyszczenie_NIPu = Nothing
+                 Try
+                     wynik = Wczytaj_PLIK_VAT7_New(Plik_JPK(Sprzedaz("A/1", " brak ")), Okno)
+                     Assert.Equal("OK", wynik(1))
+                     Assert.Equal("", CType(wynik(2), ArrayList)(0)(0))
+                 Finally
+                     File.WriteAllText(ustawienia, tresc)
+                     _Czyszczenie_NIPu = Nothing
+                 End Try
              End Sub)
     End Sub
 

@@ -36,8 +36,9 @@ Public Class TestyZapisu
         Test(Sub()
                  Importuj(Plik_JPK(Sprzedaz("B/1", "1234563218", "<TypDokumentu>FP</TypDokumentu><GTU_01>1</GTU_01><K_19>10.00</K_19><K_20>2.25</K_20>") &
                                    Sprzedaz("B/2", "1234563218", "<K_13>100.00</K_13><K_14>0.00</K_14>") &
-                                   Sprzedaz("B/3", "1234563218", "<K_19>-100.00</K_19><K_20>-23.00</K_20>")))
-                 Assert.Equal({"23", "0", "23"}, {"B/1", "B/2", "B/3"}.Select(Function(d) Elementy(Zapis(d)).Single.<VaT_Stawka>.Value))
+                                   Sprzedaz("B/3", "1234563218", "<K_19>-100.00</K_19><K_20>-23.00</K_20>") &
+                                   Sprzedaz("B/4", "1234563218", "<K_19>n/d</K_19><K_20>92.00</K_20><K_17>400.00</K_17><K_18>32.00</K_18>")))
+                 Assert.Equal({"23", "0", "23", "8"}, {"B/1", "B/2", "B/3", "B/4"}.Select(Function(d) Elementy(Zapis(d)).Single.<VaT_Stawka>.Value))
                  Assert.Equal({"0", "0", "1"}, {"B/1", "B/2", "B/3"}.Select(Function(d) Zapis(d).<VaN_Korekta>.Value))
                  Assert.Equal("GTU_01,FP", Zapis("B/1").<VaN_KodyJPK>.Value)
              End Sub)

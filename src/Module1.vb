@@ -63,14 +63,13 @@ Module Module1
                     If InStr(_ZawartoscPliku, "<tns:SprzedazWiersz") > 0 Or InStr(_ZawartoscPliku, "<tns:ZakupWiersz") > 0 Then _Przedr = "tns:"
                     If InStr(_ZawartoscPliku, "<etd:SprzedazWiersz") > 0 Or InStr(_ZawartoscPliku, "<etd:ZakupWiersz") > 0 Then _Przedr = "etd:"
                     If InStr(_ZawartoscPliku, "<nsvat:SprzedazWiersz") > 0 Or InStr(_ZawartoscPliku, "<nsvat:ZakupWiersz") > 0 Then _Przedr = "nsvat:"
-                    Dim _t0 As String = _ZawartoscPliku
                     ' The company NIP is the text after the first "NIP>" that follows "Podmiot1",
                     ' up to the next "<". The search only looks as far as "PelnaNazwa>", so NIP
                     ' must come before PelnaNazwa. For example, "<tns:NIP>1234567890</tns:NIP>"
                     ' gives "1234567890". Without "Podmiot1", Mid gets start 0 and throws. Without
                     ' "PelnaNazwa>", the last Mid gets length -1 and throws. Either way the
                     ' decode-error branch runs.
-                    Dim _t1 As String = Mid(_t0, InStr(_t0, "Podmiot1"))
+                    Dim _t1 As String = Mid(_ZawartoscPliku, InStr(_ZawartoscPliku, "Podmiot1"))
                     _t1 = Mid(_t1, 1, InStr(_t1, "PelnaNazwa>"))
                     _t1 = Mid(_t1, InStr(_t1, "NIP>") + 4)
                     _t1 = Mid(_t1, 1, InStr(_t1, "<") - 1)
@@ -119,7 +118,6 @@ Module Module1
                         Next
                         '----
                         Dim lista_pozycji_15_30 As New ArrayList
-                        Dim lista_pozycji_new As New ArrayList
                         '--------
                         w1 += 1
                         ' Integer division minus floating division is zero only for multiples of
@@ -255,7 +253,6 @@ Module Module1
                                                 Case "K_46" : _Faktura_Pozycja.Add(New String() {_Wartosc, _NazwaPola})
                                                 Case "K_47" : _Faktura_Pozycja.Add(New String() {_Wartosc, _NazwaPola})
                                                 Case Else
-                                                    Dim nic = 0
                                             End Select
                                         End If
                                     Else

@@ -690,19 +690,14 @@ Module Module_OPT1
                     'Podstawa prawna i ZWR (MPP - ZWR )(MPP) frma płatnośći od 21 pozycji (przyporządkowanie)
                     If Not IsNothing(row_faktura(8)) Then
 
-                        Dim x = 0
-                        Dim tbl_fp As New ArrayList
-                        tbl_fp = row_faktura(8)
+                        Dim tbl_fp As ArrayList = row_faktura(8)
 
                         If tbl_fp.Count > 0 Then
 
                             ' Only the first entry is tested for kind 3. A kind-3 entry at any
                             ' later position adds no code.
                             If tbl_fp(0)(0) = 3 Then
-                                x += 1
-                                Dim text As String = ""
-                                text = (tbl_fp(0)(1) & "").ToString
-                                Vat.DodajKodJPKV7Bezwarunkowo(text)
+                                Vat.DodajKodJPKV7Bezwarunkowo((tbl_fp(0)(1) & "").ToString)
 
                             End If
                         End If
@@ -858,8 +853,7 @@ Module Module_OPT1
     Private Function Dodaj_KNT(ByVal pom_tab_TraNag_row As Object) As CDNHeal.Kontrahent
         ' Dodanie kontrahenta do bazy:
 
-        Dim Kontrahent_KNT As CDNHeal.Kontrahent = New CDNHeal.KontrahentClass
-        Kontrahent_KNT = Nothing
+        Dim Kontrahent_KNT As CDNHeal.Kontrahent = Nothing
 
         ' Choosing the undetermined option on the form sends every new counterparty to the
         ' placeholder, whatever NIP the row carries.

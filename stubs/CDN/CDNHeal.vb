@@ -45,10 +45,6 @@ Namespace CDNHeal
 
     End Class
 
-    Public Class KontrahentClass
-        Inherits Kontrahent
-    End Class
-
     Public Class NumerNIP
 
         Public Property NIPKraj As String = ""

@@ -79,7 +79,7 @@ Module Module_OPT1
             Dim Rejestr_VAT_Sprzedaz As String = JK_Rejestry.Rejestr_Odczytaj("Domyślny rejestr sprzedaży", False).ToString.Trim
             Dim Rejestr_VAT_Zakup As String = JK_Rejestry.Rejestr_Odczytaj("Domyślny rejestr zakupu", False).ToString.Trim
             Dim dv_KNT As DataTable
-            Dim zero As Integer = 0
+            Dim indeks_dokumentu As Integer = 0
 
             If Form1.CheckBox_GUS.Checked Then
 
@@ -105,22 +105,22 @@ Module Module_OPT1
                 ' Pobierz dane z bazy GUS dla podmiotów które nie widnieją w bazie.
                 Dim listaPodmiotow As List(Of JK_Struktury.Podmiot) = JK_Gus.JK_GUS_PobierzDaneWielePodstawowe(nipy.ToArray, JK_Gus.ParWyszukiwaniaWiele.Nipy, Nothing)
 
-                For zero = 0 To pDokumenty_VAT.Dokumenty_VAT.Length - 1
+                For indeks_dokumentu = 0 To pDokumenty_VAT.Dokumenty_VAT.Length - 1
 
                     ' Znajdź podmiot do zaktualizowania:
-                    If If(pDokumenty_VAT.Dokumenty_VAT(zero).Podmiot.Nip, "").Trim <> "" Then
-                        If dv_KNT.Select(" Knt_Nip = '" & pDokumenty_VAT.Dokumenty_VAT(zero).Podmiot.Nip.Replace("'", "''") & "' ").Length = 0 Then
+                    If If(pDokumenty_VAT.Dokumenty_VAT(indeks_dokumentu).Podmiot.Nip, "").Trim <> "" Then
+                        If dv_KNT.Select(" Knt_Nip = '" & pDokumenty_VAT.Dokumenty_VAT(indeks_dokumentu).Podmiot.Nip.Replace("'", "''") & "' ").Length = 0 Then
 
                             ' Only documents whose NIP came back from the registry are updated.
                             ' The rest keep the data read from the file.
-                            If listaPodmiotow.Exists(Function(s) s.Nip = pDokumenty_VAT.Dokumenty_VAT(zero).Podmiot.Nip) Then
+                            If listaPodmiotow.Exists(Function(s) s.Nip = pDokumenty_VAT.Dokumenty_VAT(indeks_dokumentu).Podmiot.Nip) Then
 
-                                JK_Bibliotekax_4.Form_Status_Dodaj_Opis("szukam w GUS: " & pDokumenty_VAT.Dokumenty_VAT(zero).Podmiot.Nip & " " & pDokumenty_VAT.Dokumenty_VAT(zero).Podmiot.Nazwa.Trim, False, "", False, False)
-                                Form1.TSL_Status.Text = "Aktualizacja danych z GUS: " & pDokumenty_VAT.Dokumenty_VAT(zero).Podmiot.Nip.Trim & ControlChars.NewLine & pDokumenty_VAT.Dokumenty_VAT(zero).Podmiot.Nazwa.Trim
+                                JK_Bibliotekax_4.Form_Status_Dodaj_Opis("szukam w GUS: " & pDokumenty_VAT.Dokumenty_VAT(indeks_dokumentu).Podmiot.Nip & " " & pDokumenty_VAT.Dokumenty_VAT(indeks_dokumentu).Podmiot.Nazwa.Trim, False, "", False, False)
+                                Form1.TSL_Status.Text = "Aktualizacja danych z GUS: " & pDokumenty_VAT.Dokumenty_VAT(indeks_dokumentu).Podmiot.Nip.Trim & ControlChars.NewLine & pDokumenty_VAT.Dokumenty_VAT(indeks_dokumentu).Podmiot.Nazwa.Trim
                                 ' The document's own Podmiot is replaced here, so the counterparty
                                 ' created later is built from the registry data.
-                                pDokumenty_VAT.Dokumenty_VAT(zero).Podmiot = JK_Module_Optima.JK_Aktualizuj_Podmiot_z_Podmiotu(pDokumenty_VAT.Dokumenty_VAT(zero).Podmiot, listaPodmiotow.Find(Function(s) s.Nip = pDokumenty_VAT.Dokumenty_VAT(zero).Podmiot.Nip), JK_Module_Optima.JK_KNT_Aktualizuj_z_GUS_Enum.Aktualizuj)
-                                JK_Bibliotekax_4.Form_Status_Dodaj_Opis("      wynik: " & pDokumenty_VAT.Dokumenty_VAT(zero).Podmiot.Nazwa & ControlChars.NewLine & "             " & If(pDokumenty_VAT.Dokumenty_VAT(zero).Podmiot.Adres.KodPocztowy, "").Trim & " " & If(pDokumenty_VAT.Dokumenty_VAT(zero).Podmiot.Adres.Miasto, "").Trim & ", " & (If(pDokumenty_VAT.Dokumenty_VAT(zero).Podmiot.Adres.Ulica, "").Trim & " " & If(pDokumenty_VAT.Dokumenty_VAT(zero).Podmiot.Adres.NrDomu, "").Trim & " " & If(pDokumenty_VAT.Dokumenty_VAT(zero).Podmiot.Adres.NrLokalu, "").Trim).Trim, False, "", False, False)
+                                pDokumenty_VAT.Dokumenty_VAT(indeks_dokumentu).Podmiot = JK_Module_Optima.JK_Aktualizuj_Podmiot_z_Podmiotu(pDokumenty_VAT.Dokumenty_VAT(indeks_dokumentu).Podmiot, listaPodmiotow.Find(Function(s) s.Nip = pDokumenty_VAT.Dokumenty_VAT(indeks_dokumentu).Podmiot.Nip), JK_Module_Optima.JK_KNT_Aktualizuj_z_GUS_Enum.Aktualizuj)
+                                JK_Bibliotekax_4.Form_Status_Dodaj_Opis("      wynik: " & pDokumenty_VAT.Dokumenty_VAT(indeks_dokumentu).Podmiot.Nazwa & ControlChars.NewLine & "             " & If(pDokumenty_VAT.Dokumenty_VAT(indeks_dokumentu).Podmiot.Adres.KodPocztowy, "").Trim & " " & If(pDokumenty_VAT.Dokumenty_VAT(indeks_dokumentu).Podmiot.Adres.Miasto, "").Trim & ", " & (If(pDokumenty_VAT.Dokumenty_VAT(indeks_dokumentu).Podmiot.Adres.Ulica, "").Trim & " " & If(pDokumenty_VAT.Dokumenty_VAT(indeks_dokumentu).Podmiot.Adres.NrDomu, "").Trim & " " & If(pDokumenty_VAT.Dokumenty_VAT(indeks_dokumentu).Podmiot.Adres.NrLokalu, "").Trim).Trim, False, "", False, False)
 
                             End If
                         End If
@@ -491,8 +491,8 @@ Module Module_OPT1
     ''' </summary>
     Public Sub Dodaj_Vat_V7()
 
-        Dim stawka_odliczane As Integer = 0
-        Dim nr_kolumny_odliczenie As Integer = 0
+        Dim nr_kolumny_pierwszej As Integer = 0
+        Dim nr_kolumny_ostatniej As Integer = 0
         Dim licznik As Integer = 0
 
         If tbl_FakturyVAT7.Count > 0 Then
@@ -585,28 +585,28 @@ Module Module_OPT1
 
 
                     If row_faktura(9).ToString.Trim.ToUpper = "SPRZEDAZ" Then
-                        stawka_odliczane = 10
+                        nr_kolumny_pierwszej = 10
                         ' For a sale, the last index is one less than the smaller of 36 and the
                         ' cell count. With 20 cells, pairs run from 10 to 19. With 40 cells, they
                         ' stop at index 35.
-                        nr_kolumny_odliczenie = (JK_MIN(36, row_faktura.Count) - 1)
+                        nr_kolumny_ostatniej = (JK_MIN(36, row_faktura.Count) - 1)
 
                     Else
 
-                        stawka_odliczane = 10
+                        nr_kolumny_pierwszej = 10
                         ' A purchase reads at most indexes 10 to 16, which gives fewer amount
                         ' pairs than a sale.
-                        nr_kolumny_odliczenie = (JK_MIN(17, row_faktura.Count) - 1)
+                        nr_kolumny_ostatniej = (JK_MIN(17, row_faktura.Count) - 1)
 
                     End If
 
 
-                    For x_kolumny = stawka_odliczane To nr_kolumny_odliczenie
+                    For x_kolumny = nr_kolumny_pierwszej To nr_kolumny_ostatniej
                         Try
                             ' Each amount cell is indexed with (0), so it holds a collection whose
                             ' first item is the amount, not a bare number.
-                            Dim nazwa_kolumny_net As String = row_faktura(x_kolumny)(0)
-                            Dim nazwa_kolumny_vat As String = row_faktura(x_kolumny + 1)(0)
+                            Dim kwota_netto As String = row_faktura(x_kolumny)(0)
+                            Dim kwota_vat As String = row_faktura(x_kolumny + 1)(0)
 
                             ' The dot is turned into a comma before the comparison with 0 forces a
                             ' numeric conversion. That conversion uses the current culture, so

@@ -604,7 +604,8 @@ Module Module_OPT1
                     For x_kolumny = nr_kolumny_pierwszej To nr_kolumny_ostatniej
                         Try
                             ' Each amount cell is indexed with (0), so it holds a collection whose
-                            ' first item is the amount, not a bare number.
+                            ' first item is the amount, not a bare number. Reading both here makes a
+                            ' pair without its VAT cell fail before any element is added.
                             Dim kwota_netto As String = row_faktura(x_kolumny)(0)
                             Dim kwota_vat As String = row_faktura(x_kolumny + 1)(0)
 
